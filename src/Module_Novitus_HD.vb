@@ -27,7 +27,8 @@ Module Module_Novitus_HD
 
     ''' <summary>
     ''' Every exception here is logged and swallowed, so callers never see a failed print. The
-    ''' document is marked as fiscalised only after FinalizeReceipt succeeds.
+    ''' document is marked as fiscalised only after FinalizeReceipt succeeds. The port is closed however
+    ''' the receipt ends.
     ''' </summary>
     Public Sub PrintFiscal(ByRef dokumentID As Integer, _NumerPelny As String, _NumerNIP As String)
         Try
@@ -127,9 +128,6 @@ Module Module_Novitus_HD
                             End If
                         End If
 
-                        .Close()
-                        .Active = False
-
                     Else
 
                         JK_Komunikat(_Tlo.CZERWONE, _Ikona.BLAD, "Błąd", "Błąd Aktywacji DF!", "", _Button_Ikona.OK, "", _Button_Ikona.BRAK, True, -1, DialogResult.OK, -1, "", _Button_Ikona.BRAK, Nothing)
@@ -142,6 +140,9 @@ Module Module_Novitus_HD
             End With
         Catch ex As Exception
             LOG_Zapisz_do_LOGu("Błąd fiskalizowania dokumentu: " & _NumerPelny & " ==> " & ex.Message, "", "Ścieżka do plików LOG")
+        Finally
+            Form_Fiskal.AxOICFiscalPrinter3.Close()
+            Form_Fiskal.AxOICFiscalPrinter3.Active = False
         End Try
     End Sub
 

@@ -90,7 +90,7 @@ Namespace AxOICFiscalPrinterLib
         End Function
 
         Public Sub Close()
-            Port.Close()
+            Port?.Close()
         End Sub
     End Class
 End Namespace

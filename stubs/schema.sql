@@ -9,7 +9,7 @@ EXCEPTION WHEN duplicate_function THEN NULL;
 END $$;
 
 CREATE TABLE IF NOT EXISTS cdn.magazyny (mag_magid int PRIMARY KEY, mag_symbol text NOT NULL DEFAULT '');
-CREATE TABLE IF NOT EXISTS cdn.towary (twr_twrid int PRIMARY KEY, twr_nazwafiskalna text NOT NULL DEFAULT '');
+CREATE TABLE IF NOT EXISTS cdn.towary (twr_twrid int PRIMARY KEY, twr_nazwafiskalna text);
 CREATE TABLE IF NOT EXISTS cdn.tranag (
   trn_trnid int PRIMARY KEY, trn_numerpelny text NOT NULL DEFAULT '', trn_podnipe text NOT NULL DEFAULT '',
   trn_statusstring text NOT NULL DEFAULT '', trn_datadok varchar(10) NOT NULL DEFAULT '',

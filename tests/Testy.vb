@@ -103,6 +103,15 @@ Public Class Testy
         PrintFiscal(1, "PA/1", "")
         Assert.Contains("Błąd otwarcia portu DF!", Form_Status_Formatka.Controls(0).Text)
         Assert.Equal("3", Ufiskalizowane())
+
+        ' A receipt that throws midway still releases the port for the next one.
+        Port_COM_DF = Port
+        Tabela_WykonajPolecenie("update cdn.towary set twr_nazwafiskalna = null", False, 0)
+        Nazwy_DF = True
+        PrintFiscal(1, "PA/1", "")
+        Nazwy_DF = False
+        PrintFiscal(1, "PA/1", "")
+        Assert.Contains("SUMA 3.13 PA/1", Wydruk())
     End Sub
 
     <Fact>
