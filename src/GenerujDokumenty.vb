@@ -72,7 +72,7 @@ Module GenerujDokumenty
                 Form_Fiskal.Label_Paragon.Text = wiersz("Trn_NumerPelny")
                 Form_Fiskal.Label_Paragon.Refresh()
 
-                PrintFiscal(wiersz("TrN_TrnID"), Form_Fiskal.Label_Paragon.Text, wiersz("TrN_PodNipE"))
+                PrintFiscal(wiersz("TrN_TrnID"), Form_Fiskal.Label_Paragon.Text, wiersz("TrN_PodNipE").ToString)
 
             Catch ex As Exception
 

@@ -11,7 +11,7 @@ END $$;
 CREATE TABLE IF NOT EXISTS cdn.magazyny (mag_magid int PRIMARY KEY, mag_symbol text NOT NULL DEFAULT '');
 CREATE TABLE IF NOT EXISTS cdn.towary (twr_twrid int PRIMARY KEY, twr_nazwafiskalna text);
 CREATE TABLE IF NOT EXISTS cdn.tranag (
-  trn_trnid int PRIMARY KEY, trn_numerpelny text NOT NULL DEFAULT '', trn_podnipe text NOT NULL DEFAULT '',
+  trn_trnid int PRIMARY KEY, trn_numerpelny text NOT NULL DEFAULT '', trn_podnipe text,
   trn_statusstring text NOT NULL DEFAULT '', trn_datadok varchar(10) NOT NULL DEFAULT '',
   trn_magzrdid int NOT NULL, trn_razembrutto numeric(15,2) NOT NULL DEFAULT 0, trn_rodzaj int NOT NULL DEFAULT 0,
   trn_bufor int NOT NULL DEFAULT 0, trn_dekid int, trn_fiskalna int NOT NULL DEFAULT 0, trn_fiskalnaerr int);

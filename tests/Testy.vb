@@ -22,7 +22,7 @@ Public Class Testy
         Tabela_WykonajPolecenie("truncate cdn.tranag, cdn.traelem, cdn.towary, cdn.detalstantranag;
             insert into cdn.towary values (1, 'Nazwa fiskalna');
             insert into cdn.tranag (trn_trnid, trn_numerpelny, trn_podnipe, trn_datadok, trn_magzrdid, trn_rodzaj, trn_fiskalna, trn_fiskalnaerr) values
-              (1, 'PA/1', '', '2026-12-01', 1, 1, 0, null), (2, 'PA/2', '1234567890', '2026-12-02', 1, 2, 1, 1), (3, 'PA/3', '', '2026-12-03', 1, 1, 1, null);
+              (1, 'PA/1', null, '2026-12-01', 1, 1, 0, null), (2, 'PA/2', '1234567890', '2026-12-02', 1, 2, 1, 1), (3, 'PA/3', '', '2026-12-03', 1, 1, 1, null);
             insert into cdn.detalstantranag (dstrn_trnid, dstrn_numerpelny, dstrn_datadok) values (4, 'PD/4', '2026-12-04');
             insert into cdn.traelem (tre_trnid, tre_twrid, tre_twrnazwa, tre_stawka, tre_cenat, tre_iloscjm, tre_jm) values
               (1, 1, E'Długa nazwa\r\ntowaru', 23, 0.125, 1, 'szt'), (1, 1, 'Towar B', 8, 2, 1.5, 'kg'), (2, 1, 'Towar C', 5, 10, 1, 'szt'),
