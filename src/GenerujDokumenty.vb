@@ -72,7 +72,7 @@ Module GenerujDokumenty
                 Form_Fiskal.Label_Paragon.Text = wiersz("Trn_NumerPelny")
                 Form_Fiskal.Label_Paragon.Refresh()
 
-                PrintFiscal(wiersz("TrN_TrnID"), Form_Fiskal.Label_Paragon.Text, wiersz("TrN_PodNipE").ToString)
+                PrintFiscal(wiersz("TrN_TrnID"), Form_Fiskal.Label_Paragon.Text, wiersz("TrN_PodNipE").ToString, wiersz("TrN_MagZrdId") = -1)
 
             Catch ex As Exception
 

@@ -27,10 +27,10 @@ Module Module_Novitus_HD
 
     ''' <summary>
     ''' Every exception here is logged and swallowed, so callers never see a failed print. The
-    ''' document is marked as fiscalised only after FinalizeReceipt succeeds. The port is closed however
-    ''' the receipt ends.
+    ''' document is marked as fiscalised only after FinalizeReceipt succeeds, in CDN.DetalStanTraNag
+    ''' when _Detal is set. The port is closed however the receipt ends.
     ''' </summary>
-    Public Sub PrintFiscal(ByRef dokumentID As Integer, _NumerPelny As String, _NumerNIP As String)
+    Public Sub PrintFiscal(ByRef dokumentID As Integer, _NumerPelny As String, _NumerNIP As String, Optional _Detal As Boolean = False)
         Try
 
             With Form_Fiskal.AxOICFiscalPrinter3
@@ -122,7 +122,11 @@ Module Module_Novitus_HD
                             ' TrN_Fiskalna stays 0. The selection filter will then pick the
                             ' document up again.
                             If Ustaw_Polaczenie_SQL_NEW(0) = True Then
-                                Tabela_WykonajPolecenie("update cdn.tranag set TrN_Fiskalna = 1 , TrN_FiskalnaErr = null  where TrN_TrNID = " & dokumentID, False, 0)
+                                If _Detal Then
+                                    Tabela_WykonajPolecenie("update CDN.DetalStanTraNag set DSTrN_Fiskalna = 1 , DSTrN_FiskalnaErr = null  where DSTrN_TrnID = " & dokumentID, False, 0)
+                                Else
+                                    Tabela_WykonajPolecenie("update cdn.tranag set TrN_Fiskalna = 1 , TrN_FiskalnaErr = null  where TrN_TrNID = " & dokumentID, False, 0)
+                                End If
                             Else
                                 JK_Komunikat(_Tlo.CZERWONE, _Ikona.BLAD, "", "|Błąd fiskalizowania dokumentu: " & _NumerPelny & "|| - błąd ustanowienia połączenia z SQL dla ustawienia Fiskalny = TAK", "", _Button_Ikona.OK, "", _Button_Ikona.BRAK, True, -1, DialogResult.OK, -1, "", _Button_Ikona.BRAK, Nothing)
                             End If

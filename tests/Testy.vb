@@ -126,5 +126,6 @@ Public Class Testy
         Assert.Contains("SUMA 3.00 PD/4", Wydruk())
         Assert.Contains("SUMA 3.13 PA/1", Wydruk())
         Assert.False(GenerujDokumenty_BLAD)
+        Assert.Equal(1, Tabela_Select("*", "cdn.detalstantranag", "dstrn_fiskalna = 1", "", False, 0).Rows.Count)
     End Sub
 End Class
