@@ -45,7 +45,7 @@ Module Module_Novitus_HD
                     If .LastCmdOK Then
                         .OpenReceipt()
                         Dim wartoscParagonu As Decimal = 0
-                        Dim tabelaTowary As New DataTable
+                        Dim tabelaTowary As DataTable
                         If Nazwy_DF = True Then
                             tabelaTowary = Tabela_Select("*", "CDN.Towary INNER JOIN CDN.TraElem ON CDN.Towary.Twr_TwrId = CDN.TraElem.TrE_TwrId", "tre_trnid = " & dokumentID, "", False, 0)
                         Else
@@ -67,14 +67,13 @@ Module Module_Novitus_HD
                             nazwa = Mid(nazwa, 1, Nazwy_DF_znakow)
                             ' Converting to Integer turns a stored 23.00 into "23", so it can
                             ' match the keys in Stawki_VAT1.
-                            Dim vat_stara As Integer = CType(wiersz("TrE_Stawka"), Integer)
-                            Dim vat As Object = vat_stara.ToString.Trim  ' Ustawienie dla danej stawki vat
+                            Dim vat As String = CType(wiersz("TrE_Stawka"), Integer).ToString  ' Ustawienie dla danej stawki vat
                             ' A rate with no entry in Stawki_VAT1 prints under "A". When several
                             ' entries match, the first one wins.
                             Dim vat_DF As String = "A"
 
                             For Each pozycje_vat As String In Stawki_VAT1
-                                If vat = pozycje_vat.Split(";")(0).ToString Then
+                                If vat = pozycje_vat.Split(";")(0) Then
                                     vat_DF = pozycje_vat.Split(";")(1)
                                     Exit For
                                 End If
@@ -110,12 +109,12 @@ Module Module_Novitus_HD
                             .EndType = 3
                         End With
 
-                        Dim _wartoscParagonu = .CloseReceiptEx2(summary)
+                        Dim _wynik = .CloseReceiptEx2(summary)
 
                         ' Success is decided only by FinalizeReceipt, because the result of
                         ' CloseReceiptEx2 is replaced here.
-                        _wartoscParagonu = .FinalizeReceipt(0)
-                        If _wartoscParagonu = False Then
+                        _wynik = .FinalizeReceipt(0)
+                        If _wynik = False Then
                             LOG_Zapisz_do_LOGu("Błąd fiskalizowania dokumentu: " & _NumerPelny & " błąd: " & .LastErrorMessage & " (" & .LastNativeErrorMessage & ")", "", "Ścieżka do plików LOG")
                         Else
                             ' If the SQL connection fails, the receipt is already printed but
