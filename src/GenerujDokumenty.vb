@@ -50,19 +50,16 @@ Module GenerujDokumenty
 
         ' ImportRow matches columns by name, which is why the retail-state query aliases its
         ' columns to the TrN_ names.
-        Dim _tbl_TRN_TEMP = tabelaTRN.Copy
-
-
         ' Retail-state documents are added only when the licence version is above 1.
         If _Licencja_WersjaNr > 1 Then
             Dim tabelaTRN_DS As DataTable = Tabela_Select("DSTrN_TrnID as TrN_TrnID,DSTrN_NumerPelny as TrN_NumerPelny, (case when DSTrN_Fiskalna=1 then 'F' else ' ' end + ' ' + case when (NOT (DSTrN_FiskalnaErr IS NULL) and DSTrN_FiskalnaErr <> 0) then '#' else ' ' end + '   ' ) as TrN_StatusString, DSTrN_DataDok as TrN_DataDok, -1 as TrN_MagZrdId, DSTrN_RazemBrutto as TrN_RazemBrutto , '' as Mag_Symbol, '' as TrN_PodNipE ", "CDN.DetalStanTraNag", _filtrStanTran, "", False, 0)
             For Each wiersz As DataRow In tabelaTRN_DS.Select
-                _tbl_TRN_TEMP.ImportRow(wiersz)
+                tabelaTRN.ImportRow(wiersz)
             Next
         End If
 
 
-        For Each wiersz As DataRow In _tbl_TRN_TEMP.Rows
+        For Each wiersz As DataRow In tabelaTRN.Rows
 
             Form_Fiskal.TSL_Status.Text = "Fiskalizacja paragonu : " & wiersz("Trn_NumerPelny")
 
