@@ -35,7 +35,7 @@ Partial Class Form_Fiskal
         '
         Me.DGV_DOK_Paragon.AllowUserToAddRows = False
         Me.DGV_DOK_Paragon.AllowUserToDeleteRows = False
-        Me.DGV_DOK_Paragon.Anchor = CType(15, System.Windows.Forms.AnchorStyles)
+        Me.DGV_DOK_Paragon.Anchor = System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right
         Me.DGV_DOK_Paragon.Location = New System.Drawing.Point(12, 35)
         Me.DGV_DOK_Paragon.ReadOnly = True
         Me.DGV_DOK_Paragon.Size = New System.Drawing.Size(660, 390)

@@ -93,7 +93,7 @@ Public Class Testy
         Assert.Contains("Towar B 1.5 kg x 2.0000 = 3.00 B", tekst)
         Assert.Contains("SUMA 3.13 PA/1", tekst)
         Assert.Contains("Nazwa fiskalna 1 szt", tekst)
-        Assert.Equal({"NIP 1234567890"}, tekst.Split({vbLf}, 0).Where(Function(l) l.StartsWith("NIP")))
+        Assert.Equal({"NIP 1234567890"}, tekst.Split({vbLf}, StringSplitOptions.None).Where(Function(l) l.StartsWith("NIP")))
         Assert.Equal("1,2,3", Ufiskalizowane())
     End Sub
 
